@@ -142,6 +142,7 @@ Public Class SwAddin
 
            'Setup callbacks
            iSwApp.SetAddinCallbackInfo(0, Me, addinID)
+           iCmdMgr = iSwApp.GetCommandManager(Cookie)
 
 		SwEventPtr = CType(iSwApp, SldWorks)
 
@@ -194,6 +195,7 @@ Public Class SwAddin
 
            'AddMenuItem3(swMenuItemType_e, addinID, のあとにTab区切りでMenu名と処理コマンドをそのあとの引数として渡す
            iSwApp.AddMenuItem3(3, addinID, "部品表プロパティ登録ツール@コレクションキットR", 0, "BOMPropSetting", "BOMPropSetEnable", TOOLNAME, "")
+           AddCommandMgr()
 
            Ckit.g_AddinMenuSW = 1
 
@@ -227,6 +229,7 @@ Public Class SwAddin
        Public Function DisconnectFromSW() As Boolean Implements SolidWorks.Interop.swpublished.SwAddin.DisconnectFromSW
            'メニュー削除
            iSwApp.RemoveMenu(swDocumentTypes_e.swDocDRAWING, "部品表プロパティ登録ツール@コレクションキットR", "")
+           RemoveCommandMgr()
 
            ' Releasing the COM reference and forcing a collection lets SolidWorks drop the add-in
            ' without waiting for the finaliser.
