@@ -64,7 +64,6 @@ Namespace SolidWorks.Interop.sldworks
         Public ReadOnly Frame As Frame
         Public ReadOnly CommandManager As New CommandManager
         Public CallbackObject As Object
-        Public CallbackCookie As Integer
 
         Public Sub New(ByVal revisionNumber As String)
             revision = revisionNumber
@@ -77,7 +76,6 @@ Namespace SolidWorks.Interop.sldworks
 
         Public Function SetAddinCallbackInfo(ByVal moduleHandle As Integer, ByVal callbacks As Object, ByVal cookie As Integer) As Boolean
             CallbackObject = callbacks
-            CallbackCookie = cookie
             Return True
         End Function
 
@@ -154,8 +152,6 @@ Namespace SolidWorks.Interop.sldworks
         Public Name As String
         Public Callback As String
         Public EnableMethod As String
-        Public UserID As Integer
-        Public Options As Integer
     End Class
 
     Public Class CommandGroup
@@ -171,7 +167,7 @@ Namespace SolidWorks.Interop.sldworks
         Public ReadOnly Items As New List(Of CommandItem)
 
         Public Function AddCommandItem2(ByVal name As String, ByVal position As Integer, ByVal hint As String, ByVal toolTip As String, ByVal imageListIndex As Integer, ByVal callback As String, ByVal enableMethod As String, ByVal userID As Integer, ByVal menuTBOption As Integer) As Integer
-            Items.Add(New CommandItem With {.Name = name, .Callback = callback, .EnableMethod = enableMethod, .UserID = userID, .Options = menuTBOption})
+            Items.Add(New CommandItem With {.Name = name, .Callback = callback, .EnableMethod = enableMethod})
             Return Items.Count - 1
         End Function
 
