@@ -63,7 +63,7 @@ Public Class FenbeLorForm
         ReturnValue = 0
 
         Dim IsBlankprop As New System.Text.StringBuilder(1024)
-        GetPrivateProfileString("BOMPropSet", "IsBlank", "true", IsBlankprop, IsBlankprop.Capacity, iniFile)
+        GetPrivateProfileString("BOMPropSet", "IsBlank", "True", IsBlankprop, IsBlankprop.Capacity, iniFile)
         CheckBox1.Checked = TF(IsBlankprop.ToString)
 
 
@@ -311,6 +311,7 @@ Public Class FenbeLorForm
                             Next
                             dgr.Cells(TotalNumColumn).Value = "ﾕｰｻﾞｰ定義"
                             dgr.Cells(TotalNumColumn + 1).Value = pModelPathName
+                            dgr.Tag = row
                             DataGridView1.Rows.AddRange(dgr)
                         Next
                     End If
@@ -381,13 +382,16 @@ Public Class FenbeLorForm
                     swModel = swApp.GetOpenDocumentByName(DocName)
                     swConfigMgr = swModel.ConfigurationManager
 
-                    ' The grid row index is passed as the table row. With the header on top and
-                    ' one path per BOM row, grid row j shows table row j.
-                    components = swSelectedBOMTableAnno.GetComponents(j)
-                    ' The configuration comes from the first component on that row. Without
-                    ' components, the model's active configuration is used.
+                    ' Each grid row keeps the table row it was read from in its Tag.
+                    components = swSelectedBOMTableAnno.GetComponents(DataGridView1.Rows(j).Tag)
+                    ' The configuration comes from the row's component of this model, else from the
+                    ' first component on that row. Without components, the model's active
+                    ' configuration is used.
                     If (Not components Is Nothing) AndAlso components.Length > 0 Then
                         swComp = components(0)
+                        For Each rowComp As Component2 In components
+                            If String.Equals(rowComp.GetPathName, DocName, StringComparison.OrdinalIgnoreCase) Then swComp = rowComp : Exit For
+                        Next
                         swCurrentConfig = swModel.GetConfigurationByName(swComp.ReferencedConfiguration)
                     Else
                         swCurrentConfig = swConfigMgr.ActiveConfiguration
@@ -451,7 +455,10 @@ Public Class FenbeLorForm
 
             Next
         Catch ex As Exception
-
+            ' A failing row (a model that is not open, a property call that throws) stops the run:
+            ' the user is told which model failed, and the form stays open.
+            MsgBox("プロパティの登録に失敗しました。" & vbCr & DocName & vbCr & ex.Message, MsgBoxStyle.Critical, "部品表プロパティ登録ツール")
+            Exit Sub
         End Try
 
         'プロパティ実行メッセージ

@@ -81,9 +81,11 @@ Public Class SwAddin
                addinkey.SetValue(Nothing, 1)
                addinkey.SetValue("Description", SWattr.Description)
                addinkey.SetValue("Title", SWattr.Title)
+               addinkey.Close()
                keyname = "Software\SolidWorks\AddInsStartup\{" & t.GUID.ToString() & "}"
                addinkey = keyloc.CreateSubKey(keyname)
                addinkey.SetValue("", 1, Microsoft.Win32.RegistryValueKind.DWord)
+               addinkey.Close()
            Catch nl As System.NullReferenceException
                Console.WriteLine("There was a problem registering this dll: SWattr is null.\n " & nl.Message)
                System.Windows.Forms.MessageBox.Show("There was a problem registering this dll: SWattr is null.\n" & nl.Message)
@@ -103,11 +105,14 @@ Public Class SwAddin
                regkey = Microsoft.Win32.Registry.LocalMachine
                keyloc = Microsoft.Win32.Registry.CurrentUser
                Dim keyname As String = "SOFTWARE\SolidWorks\Addins\{" & t.GUID.ToString() & "}"
-               ' DeleteSubKey throws when the key is absent. The catch below reports it rather
-               ' than failing unregistration.
-               regkey.DeleteSubKey(keyname)
-               keyname = "Software\SolidWorks\AddInsStartup\{" & t.GUID.ToString() & "}"
-               keyloc.DeleteSubKey(keyname)
+               ' DeleteSubKey throws when the key is absent or may not be deleted. The per-user
+               ' startup key is deleted all the same, and the catch below reports the error.
+               Try
+                   regkey.DeleteSubKey(keyname)
+               Finally
+                   keyname = "Software\SolidWorks\AddInsStartup\{" & t.GUID.ToString() & "}"
+                   keyloc.DeleteSubKey(keyname)
+               End Try
            Catch nl As System.NullReferenceException
                Console.WriteLine("There was a problem unregistering this dll: SWattr is null.\n " & nl.Message)
                System.Windows.Forms.MessageBox.Show("There was a problem unregistering this dll: SWattr is null.\n" & nl.Message)
@@ -165,6 +170,7 @@ Public Class SwAddin
                    dcomptime = CDate(Regsubkey.GetValue("99", Format(My.Computer.Clock.LocalTime, "yyyy'/'MM'/'dd HH':'mm':'ss")))
                    tsDiff = CDate(Format(My.Computer.Clock.LocalTime, "yyyy'/'MM'/'dd HH':'mm':'ss")) - dcomptime
                    If tsDiff.TotalSeconds >= 0.5 And tsDiff.TotalSeconds <= 30 Then
+                       Regsubkey.Close()
                        Return False
                    End If
                End If
@@ -183,8 +189,10 @@ Public Class SwAddin
                If Not Regsubkey Is Nothing Then
                    Regsubkey.SetValue("99", Format(My.Computer.Clock.LocalTime, "yyyy'/'MM'/'dd HH':'mm':'ss"))
                Else
-                   Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\CKIT\BTKIT0010100SWCK2010").SetValue("99", Format(My.Computer.Clock.LocalTime, "yyyy'/'MM'/'dd HH':'mm':'ss"))
+                   Regsubkey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\CKIT\BTKIT0010100SWCK2010")
+                   Regsubkey.SetValue("99", Format(My.Computer.Clock.LocalTime, "yyyy'/'MM'/'dd HH':'mm':'ss"))
                End If
+               Regsubkey.Close()
                Return False
            End If
 

@@ -473,10 +473,16 @@ Namespace SolidWorks.Interop.sldworks
 
     Public Class Component2
         Public ReadOnly Property ReferencedConfiguration As String
+        Private ReadOnly pathName As String
 
-        Public Sub New(ByVal configurationName As String)
+        Public Sub New(ByVal modelPath As String, ByVal configurationName As String)
+            pathName = modelPath
             ReferencedConfiguration = configurationName
         End Sub
+
+        Public Function GetPathName() As String
+            Return pathName
+        End Function
     End Class
 
     Public Class ConfigurationManager

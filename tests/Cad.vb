@@ -21,10 +21,11 @@ Friend Class Cad
         Bom1.ModelPaths(1) = {PartA.GetPathName()}
         Bom1.ModelPaths(2) = {PartB.GetPathName()}
         Bom1.ModelPaths(3) = {PartA.GetPathName()}
-        Bom1.Components(3) = {New Component2("Red")}
+        Bom1.Components(3) = {New Component2(PartA.GetPathName(), "Red")}
         ' Header at the bottom; one BOM row that lists both parts.
         Bom2 = AddBom("BOM2", Sheet1, New BomTable("Anno2", 2, {"AB", "2"}, {"品名", "数量"}))
         Bom2.ModelPaths(0) = {PartA.GetPathName(), PartB.GetPathName()}
+        Bom2.Components(0) = {New Component2(PartA.GetPathName(), "Red"), New Component2(PartB.GetPathName(), "Blue")}
         AddBom("BOM3", Sheet2, New BomTable("Anno3", 1, {"他"}, {"z"}))
         Ckit.swApplication = App
     End Sub

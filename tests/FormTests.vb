@@ -135,6 +135,26 @@ Public Class FormTests
     End Sub
 
     <Fact>
+    Public Sub Execute_WritesEachModelOfABottomHeaderRowToItsOwnConfiguration()
+        Open()
+        form.ComboBox2.SelectedIndex = 1
+        form.DataGridView1.SelectAll()
+        form.Button4.PerformClick()
+        Assert.Equal({"実行が完了しました。"}, Answer(Sub() form.Button1.PerformClick()))
+        Dim expected = {New KeyValuePair(Of String, String)("品名", "AB"), New KeyValuePair(Of String, String)("数量", "2")}
+        Assert.Equal(expected, CType(cad.PartA.GetConfigurationByName("Red"), Configuration).CustomPropertyManager.Values)
+        Assert.Equal(expected, CType(cad.PartB.GetConfigurationByName("Blue"), Configuration).CustomPropertyManager.Values)
+    End Sub
+
+    <Fact>
+    Public Sub Execute_ReportsAModelThatIsNotOpenAndKeepsTheForm()
+        cad.App.Documents.Remove(cad.PartB)
+        Open()
+        Assert.StartsWith("プロパティの登録に失敗しました。" & vbCr & "C:\cad\b.SLDPRT" & vbCr, Assert.Single(Answer(Sub() form.Button1.PerformClick())))
+        Assert.True(form.Visible)
+    End Sub
+
+    <Fact>
     Public Sub Execute_RefusesWhenNoColumnIsTicked()
         Open()
         For column = 0 To 2
