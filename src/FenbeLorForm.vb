@@ -29,7 +29,7 @@ Public Class FenbeLorForm
     Friend CurRow As Integer
     Friend CurCol As Integer
 
-    Private Sub Form8_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub FenbeLorForm_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         '''multiple SWs
         Dim SWProcessID As Integer = 1
         SWProcessID = Process.ProcessStop("SLDWORKS")
