@@ -31,11 +31,10 @@ Public Class FenbeLorForm
 
     Private Sub FenbeLorForm_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         '''multiple SWs
-        Dim SWProcessID As Integer = 1
-        SWProcessID = Process.ProcessStop("SLDWORKS")
-        ' Only a result of exactly 1 lets loading go on; 0, negatives and anything above 1 close
+        Dim SWProcessCount As Integer = Process.ProcessCount("SLDWORKS")
+        ' Only a count of exactly 1 lets loading go on; 0, negatives and anything above 1 close
         ' the form.
-        If SWProcessID > 1 Or SWProcessID <= 0 Then
+        If SWProcessCount > 1 Or SWProcessCount <= 0 Then
             MessageBox.Show("このﾏｼﾝで複数 SolidWorksｾｸｼｮﾝが起動されています。" & vbCrLf & "SolidWorksｾｸｼｮﾝを確認してください。", "部品表プロパティ登録ツール", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, MessageBoxOptions.DefaultDesktopOnly)
             Me.Close()
             ' Close inside Load does not stop this method, so Exit Sub is needed to skip the rest.
