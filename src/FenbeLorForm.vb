@@ -50,16 +50,9 @@ Public Class FenbeLorForm
             Exit Sub
         End If
 
-        Dim ReturnValue As Integer = 0
-
         ' A missing key places the window at 50, 50.
-        ReturnValue = GetPrivateProfileInt("BOMPropSet", "Left", 50, iniFile)
-        Loc_X = ReturnValue
-        ReturnValue = 0
-
-        ReturnValue = GetPrivateProfileInt("BOMPropSet", "Top", 50, iniFile)
-        Loc_Y = ReturnValue
-        ReturnValue = 0
+        Loc_X = GetPrivateProfileInt("BOMPropSet", "Left", 50, iniFile)
+        Loc_Y = GetPrivateProfileInt("BOMPropSet", "Top", 50, iniFile)
 
         Dim IsBlankprop As New System.Text.StringBuilder(1024)
         GetPrivateProfileString("BOMPropSet", "IsBlank", "True", IsBlankprop, IsBlankprop.Capacity, iniFile)
@@ -267,35 +260,32 @@ Public Class FenbeLorForm
                 ' 行追加を変更できなくする。
                 .AllowUserToAddRows = False
 
-                Dim SelectedBOMTableAnno As BomTableAnnotation = TableAnnotation
-                swSelectedBOMTableAnno = SelectedBOMTableAnno
+                swSelectedBOMTableAnno = TableAnnotation
 
-                Dim DG1 As New DataGridView
-                DG1 = DataGridView1
-                DG1.Rows.Add()
+                DataGridView1.Rows.Add()
                 ' This header value marks the checkbox row. CellClick, Button3 and Button4 test
                 ' for "checkbox" to tell it from BOM rows, and row headers are hidden, so the
                 ' marker never shows.
-                DG1.Rows(0).HeaderCell.Value = "checkbox"
+                DataGridView1.Rows(0).HeaderCell.Value = "checkbox"
                 For j As Integer = 0 To TotalNumColumn - 1
                     Dim check As New DataGridViewCheckBoxCell
                     '部品表うソかったらチェックfalse
-                    If DG1.Columns(j).HeaderText = "" Then
+                    If DataGridView1.Columns(j).HeaderText = "" Then
                         check.Value = False
                         check.Style.BackColor = Color.Gray
                     Else
                         check.Value = True
                     End If
-                    DG1.Item(j, 0) = check
-                    DG1.Item(j, 0).Style.Alignment = DataGridViewContentAlignment.MiddleCenter
+                    DataGridView1.Item(j, 0) = check
+                    DataGridView1.Item(j, 0).Style.Alignment = DataGridViewContentAlignment.MiddleCenter
                 Next
                 ' Row 0 gets an empty target cell and no path, which keeps it out of the write
                 ' loop in Button1_Click.
-                DG1.Item(TotalNumColumn, 0).Value = ""
+                DataGridView1.Item(TotalNumColumn, 0).Value = ""
 
                 'サブ部品表も
                 For row As Long = nStartRow To nEndRow
-                    pModelPathNames = SelectedBOMTableAnno.GetModelPathNames(row, sModelPathName, sComponentXform)
+                    pModelPathNames = swSelectedBOMTableAnno.GetModelPathNames(row, sModelPathName, sComponentXform)
                     If Not IsNothing(pModelPathNames) Then
                         ' A BOM row that lists several model paths gets one grid row per path,
                         ' each with the same displayed text.
@@ -304,7 +294,7 @@ Public Class FenbeLorForm
                             dgr.CreateCells(DataGridView1)
                             For i = 0 To TotalNumColumn - 1
                                 dgr.Cells(i).Value = TableAnnotation.DisplayedText(row, i)
-                                If DG1.Columns(i).HeaderText = "" Then
+                                If DataGridView1.Columns(i).HeaderText = "" Then
                                     dgr.Cells(i).Style.BackColor = Color.Gray
                                 End If
                             Next
@@ -316,10 +306,9 @@ Public Class FenbeLorForm
                     End If
                 Next
 
-                Dim ColumnCnt As Integer = DataGridView1.ColumnCount
                 ' The last column holds the model path that Button1_Click opens; it is kept but
                 ' hidden.
-                DataGridView1.Columns(ColumnCnt - 1).Visible = False
+                DataGridView1.Columns(DataGridView1.ColumnCount - 1).Visible = False
 
             End With
         Catch ex As Exception
