@@ -149,7 +149,7 @@ Public Class SwAddin
            iSwApp.SetAddinCallbackInfo(0, Me, addinID)
            iCmdMgr = iSwApp.GetCommandManager(Cookie)
 
-		SwEventPtr = CType(iSwApp, SldWorks)
+		SwEventPtr = iSwApp
 
            openDocs = New Hashtable()
 
@@ -209,7 +209,7 @@ Public Class SwAddin
 
            ' If the licence-return item already sits under the shared menu, the three shared
            ' items are not added a second time.
-           ltmp = CType(iSwApp.Frame.GetSubMenuCount(swDocumentTypes_e.swDocNONE, "コレクションキットR"), Integer)
+           ltmp = iSwApp.Frame.GetSubMenuCount(swDocumentTypes_e.swDocNONE, "コレクションキットR")
            Dim v As Object
            If ltmp > 0 Then
                v = iSwApp.Frame.GetSubMenus(swDocumentTypes_e.swDocNONE, "コレクションキットR")
@@ -409,7 +409,6 @@ Public Class SwAddin
 
            Dim vTable() As Object
            Dim Bom As BomFeature
-           Dim fetr As Object
            Dim swModel As ModelDoc2
            Dim swDraw As DrawingDoc
            Dim swSheet As Sheet
@@ -428,9 +427,7 @@ Public Class SwAddin
            Dim swFeatureMgr = swModel.FeatureManager
            swSheet = CType(swDraw.GetCurrentSheet, Sheet)
 
-           fetr = swDraw.FirstFeature
-
-           swFeature = CType(fetr, Feature)
+           swFeature = CType(swDraw.FirstFeature, Feature)
            Do While Not swFeature Is Nothing
                If swFeature.GetTypeName2 = "BomFeat" Then
                    Bom = CType(swFeature.GetSpecificFeature2, BomFeature)
