@@ -201,8 +201,8 @@ Public Class SwAddin
                Return False
            End If
 
-           'AddMenuItem3(swMenuItemType_e, addinID, のあとにTab区切りでMenu名と処理コマンドをそのあとの引数として渡す
-           iSwApp.AddMenuItem3(3, addinID, "部品表プロパティ登録ツール@コレクションキットR", 0, "BOMPropSetting", "BOMPropSetEnable", TOOLNAME, "")
+           'AddMenuItem3(swDocumentTypes_e, addinID, のあとにTab区切りでMenu名と処理コマンドをそのあとの引数として渡す
+           iSwApp.AddMenuItem3(swDocumentTypes_e.swDocDRAWING, addinID, "部品表プロパティ登録ツール@コレクションキットR", 0, "BOMPropSetting", "BOMPropSetEnable", TOOLNAME, "")
            AddCommandMgr()
 
            Ckit.g_AddinMenuSW = 1
@@ -222,11 +222,11 @@ Public Class SwAddin
            End If
            If Ckit.g_AddinMenuSW = 1 Then
 
-               ' An empty item name before "@" creates the parent menu itself. Type 0 is
-               ' swDocNONE, so these items are available without an open document.
-               iSwApp.AddMenuItem3(0, addinID, "@コレクションキットR", -1, "", "", "コレクションキットR", "")
-               iSwApp.AddMenuItem3(0, addinID, "ライセンス返却@コレクションキットR", -1, "PririmexLHenkyaku", "", "コレクションキットR", "")
-               iSwApp.AddMenuItem3(0, addinID, "残日数表示@コレクションキットR", -1, "PririmexLkcheck", "", "コレクションキットR", "")
+               ' An empty item name before "@" creates the parent menu itself. With swDocNONE,
+               ' these items are available without an open document.
+               iSwApp.AddMenuItem3(swDocumentTypes_e.swDocNONE, addinID, "@コレクションキットR", -1, "", "", "コレクションキットR", "")
+               iSwApp.AddMenuItem3(swDocumentTypes_e.swDocNONE, addinID, "ライセンス返却@コレクションキットR", -1, "PririmexLHenkyaku", "", "コレクションキットR", "")
+               iSwApp.AddMenuItem3(swDocumentTypes_e.swDocNONE, addinID, "残日数表示@コレクションキットR", -1, "PririmexLkcheck", "", "コレクションキットR", "")
            End If
 
            Return True
@@ -264,9 +264,9 @@ Public Class SwAddin
            Dim getDataResult As Boolean = iCmdMgr.GetGroupDataFromRegistry(mainCmdGroupID, regKeyAddin)
 
            ' Must list the user IDs of every command item added to the group, here only
-           ' mainItemID1 (0). When the registry copy differs, the saved group layout is
+           ' mainItemID1. When the registry copy differs, the saved group layout is
            ' discarded.
-           Dim cmgPropIDs As Integer() = {0}
+           Dim cmgPropIDs As Integer() = {mainItemID1}
 
            If getDataResult Then
 
