@@ -111,7 +111,7 @@ Public Class FenbeLorForm
                 swFeat = swFeat.GetNextFeature()
             Loop
 
-            '現在のシートに配置されている部品表の逆引きとアセンブリ名主手
+            '現在のシートに配置されている部品表の逆引きとアセンブリ名取得
             Dim swView2 As Object = Nothing
             Dim swModel2 As IModelDoc = Nothing
             Dim swAssy2 As AssemblyDoc = Nothing
@@ -269,7 +269,7 @@ Public Class FenbeLorForm
                 DataGridView1.Rows(0).HeaderCell.Value = "checkbox"
                 For j As Integer = 0 To TotalNumColumn - 1
                     Dim check As New DataGridViewCheckBoxCell
-                    '部品表うソかったらチェックfalse
+                    '見出しが空欄ならチェックfalse
                     If DataGridView1.Columns(j).HeaderText = "" Then
                         check.Value = False
                         check.Style.BackColor = Color.Gray

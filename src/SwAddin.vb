@@ -300,7 +300,7 @@ Public Class SwAddin
            cmdGroup.SmallIconList = strIconPath & "\ToolbarSmall.bmp"
            cmdGroup.LargeMainIcon = strIconPath & "\MainIconLarge.bmp"
            cmdGroup.SmallMainIcon = strIconPath & "\MainIconSmall.bmp"
-           'Add comman items to group
+           'Add command items to group
            cmdIndex0 = cmdGroup.AddCommandItem2(TOOLNAME, -1, "部品表の情報を各パーツに設定します。", TOOLNAME, -1, "BOMPropSetting", "BOMPropSetEnable", mainItemID1, _
                swCommandItemType_e.swMenuItem Or swCommandItemType_e.swToolbarItem)
 
